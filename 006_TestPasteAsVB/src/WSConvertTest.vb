@@ -60,4 +60,21 @@ Public Class WSConvertTest
         Assert.AreEqual(expected, actual, "PasteAsVB.WSConvert.Convert did not return the expected value.")
     End Sub
 
+    '''<summary>
+    '''A test for the proxy's ExecuteAsync, whose answer comes through ExecuteCompleted
+    '''</summary>
+    <TestMethod()> _
+    Public Sub ExecuteAsyncTest()
+        Dim proxy As New PasteAsVB.CSToVBWebService.ConvertCSharp2VBService
+        Dim completed As PasteAsVB.CSToVBWebService.ExecuteCompletedEventArgs = Nothing
+        Dim done As New System.Threading.ManualResetEvent(False)
+        AddHandler proxy.ExecuteCompleted, Sub(sender As Object, e As PasteAsVB.CSToVBWebService.ExecuteCompletedEventArgs)
+                                               completed = e
+                                               done.Set()
+                                           End Sub
+        proxy.ExecuteAsync(My.Computer.FileSystem.ReadAllText(DataDir + "\CSCode.txt"))
+        Assert.IsTrue(done.WaitOne(30000), "ExecuteCompleted was not raised.")
+        Assert.AreEqual(My.Computer.FileSystem.ReadAllText(DataDir + "\WSVBCode.txt"), completed.Result)
+    End Sub
+
 End Class
