@@ -27,10 +27,9 @@ Public Class CodeDomHelpersTest
         Dim customer As CodeTypeDeclaration = ns.Types(0)
         Assert.AreEqual("Customer", customer.Name)
         Assert.IsTrue(customer.IsPartial)
-        Dim id As CodeMemberProperty = customer.Members.OfType(Of CodeMemberProperty)().Single(Function(p) p.Name = "customerid")
-        Assert.AreEqual(GetType(Integer).FullName, id.Type.BaseType)
-        Dim companyName As CodeMemberProperty = customer.Members.OfType(Of CodeMemberProperty)().Single(Function(p) p.Name = "companyname")
-        Assert.AreEqual(GetType(String).FullName, companyName.Type.BaseType)
+        Dim properties = customer.Members.OfType(Of CodeMemberProperty)().ToDictionary(Function(p) p.Name, Function(p) p.Type.BaseType)
+        Assert.AreEqual(GetType(Integer).FullName, properties("customerid"))
+        Assert.AreEqual(GetType(String).FullName, properties("companyname"))
 
         Dim collection As CodeTypeDeclaration = ns.Types(1)
         Assert.AreEqual("CustomerCollection", collection.Name)
