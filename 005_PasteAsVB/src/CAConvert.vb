@@ -17,8 +17,8 @@ Public Class CAConvert
         ' This call blocks until the service replies, and network or HTTP failures reach the
         ' caller as a WebException.
         Dim responseData() As Byte = client.UploadValues("http://www.carlosag.net/Tools/CodeTranslator/translate.ashx", "POST", col)
-        ' The whole reply is decoded as ASCII text and returned as the converted code.
-        Dim output As String = System.Text.Encoding.ASCII.GetString(responseData)
+        ' The whole reply is decoded as UTF-8 text and returned as the converted code.
+        Dim output As String = System.Text.Encoding.UTF8.GetString(responseData)
         Return output
     End Function
 

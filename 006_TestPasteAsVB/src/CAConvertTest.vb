@@ -59,6 +59,8 @@ Public Class CAConvertTest
         ' String equality is exact, so a difference in whitespace or line endings also fails the
         ' test.
         Assert.AreEqual(expected, actual, "PasteAsVB.CAConvert.Convert did not return the expected value.")
+        ' Characters outside ASCII in literals and comments come back unchanged.
+        Assert.AreEqual("' string s = ""café""; // naïve", target.Convert("string s = ""café""; // naïve"))
     End Sub
 
 End Class
