@@ -28,8 +28,8 @@ namespace Samples {
             CodeProvider.GenerateCodeFromCompileUnit(CCU, sw, null);
             string res = sw.ToString();
             sw.Close();
-            // Any character outside ASCII becomes '?' in the returned bytes.
-            return Encoding.ASCII.GetBytes(res);
+            // The text is returned as UTF-8 bytes.
+            return Encoding.UTF8.GetBytes(res);
         }
     }
 }

@@ -51,12 +51,18 @@ namespace Samples.MyTasks
 
             CodeCompileUnit compileUnit = CodeDomHelpers.BuildCodeTreeFromMapFile(mappingInfo);
             StreamWriter sw = new StreamWriter(this.OutputFileName);
-            // Language is passed as a CodeDOM language name, "CS" unless set; a name with no
-            // registered provider makes CreateProvider throw after the output file has already
-            // been opened.
-            CodeDomProvider provider = CodeDomProvider.CreateProvider(_language);
-            provider.GenerateCodeFromCompileUnit(compileUnit, sw, null);
-            sw.Close();
+            try
+            {
+                // Language is passed as a CodeDOM language name, "CS" unless set; a name with no
+                // registered provider makes CreateProvider throw after the output file has already
+                // been opened, and the writer is closed either way.
+                CodeDomProvider provider = CodeDomProvider.CreateProvider(_language);
+                provider.GenerateCodeFromCompileUnit(compileUnit, sw, null);
+            }
+            finally
+            {
+                sw.Close();
+            }
             return true;
         }
     }

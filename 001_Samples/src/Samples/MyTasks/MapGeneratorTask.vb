@@ -68,9 +68,12 @@ Namespace Samples.MyTasks
 
             ' The StreamWriter replaces any existing file at that path.
             Dim writer As New StreamWriter(OutputFileName)
-            cdp = CodeDomProvider.CreateProvider(_language)
-            cdp.GenerateCodeFromCompileUnit(cu, writer, Nothing)
-            writer.Close()
+            Try
+                cdp = CodeDomProvider.CreateProvider(_language)
+                cdp.GenerateCodeFromCompileUnit(cu, writer, Nothing)
+            Finally
+                writer.Close()
+            End Try
             ' Failures throw out of Execute rather than returning False.
             Return True
         End Function
