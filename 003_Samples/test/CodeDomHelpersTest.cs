@@ -93,7 +93,7 @@ namespace Samples.Tests
         public void TableMappingGeneratorGeneratesFromLiveTable()
         {
             var tool = new TableMappingGenerator { CodeProvider = new VBCodeProvider() };
-            string source = Encoding.ASCII.GetString(tool.Generate("Customers.map", CustomersMap));
+            string source = Encoding.UTF8.GetString(tool.Generate("Customers.map", CustomersMap));
             StringAssert.Contains(source, "Public Overridable Property customerid() As Integer");
             StringAssert.Contains(source, "Inherits List(Of Customer)");
             StringAssert.Contains(source, "Return \"Host=localhost;Username=samples;Password=samples;Database=postgres\"");
