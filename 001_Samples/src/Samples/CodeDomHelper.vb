@@ -178,9 +178,9 @@ Public Class CodeDomHelpers
 
                 ' The mapping's connection string is embedded as a literal in the generated
                 ' source.
-                Dim fieldRefEx = New CodePrimitiveExpression(tableDesc.ConnectionString)
+                Dim connectionStringEx = New CodePrimitiveExpression(tableDesc.ConnectionString)
 
-                Dim get_return = New CodeMethodReturnStatement(fieldRefEx)
+                Dim get_return = New CodeMethodReturnStatement(connectionStringEx)
                 ctmProperty.GetStatements.Add(get_return)
 
                 ctdGateway.Members.Add(ctmProperty)
